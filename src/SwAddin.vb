@@ -148,6 +148,7 @@ Public Class SwAddin
                 ' A stored time 0.5 to 30 s before now means the message was just shown, so
                 ' loading is refused without showing it again.
                 If LC_SA.TotalSeconds >= 0.5 And LC_SA.TotalSeconds <= 30 Then
+                    PririmexCMNKey.Close()
                     Return False
                 End If
             End If
@@ -164,10 +165,12 @@ Public Class SwAddin
                 ' The time of this refusal is stored so that the check above can suppress a
                 ' repeat.
                 PririmexCMNKey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                PririmexCMNKey.Close()
             Else
                 Dim NwKey As Microsoft.Win32.RegistryKey
                 NwKey = My.Computer.Registry.CurrentUser.CreateSubKey("Software\CKIT\BTKIT0010100SWCK2010")
                 NwKey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                NwKey.Close()
             End If
             Return False
         End If
@@ -225,6 +228,7 @@ Public Class SwAddin
                 End If
             End If
         End If
+        COMMON_KEY.Close()
         Return True
     End Function
 
@@ -236,16 +240,18 @@ Public Class SwAddin
             Dim PririmexCMNKey As Microsoft.Win32.RegistryKey
             PririmexCMNKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\CKIT\BTKIT0010100SWCK2010", True)
             sKeyName = PririmexCMNKey.GetValue("06", "")
+            PririmexCMNKey.Close()
             ' This repeats the DLL check made on connect. When it matches, the kit items are left
-            ' in place and the method returns here.
+            ' in place.
             If sKeyName <> "" Then
                 If Dir(sKeyName & "\PririmexSWCKit.dll") <> "" Then
                     g_AddinMenuSW = 0
-                    Return True
                 End If
             End If
-            iSwApp.RemoveMenu(0, "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", "")
-            iSwApp.RemoveMenu(0, "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", "")
+            If g_AddinMenuSW = 1 Then
+                iSwApp.RemoveMenu(0, "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", "")
+                iSwApp.RemoveMenu(0, "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", "")
+            End If
         End If
         '--- added iSwApp Release pattern rev. 1
         Marshal.ReleaseComObject(iSwApp)
