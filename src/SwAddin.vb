@@ -197,13 +197,13 @@ Public Class SwAddin
             COMMON_KEY.SetValue("30", "ファイル名禁則文字チェック," + My.Application.Info.DirectoryPath + "\RentaVel.dll")
         End If
         g_AddinMenuSW = 1
-        Dim iProcessID As Integer, i As Integer
+        Dim kitSubMenuCount As Integer, i As Integer
         ' If "ライセンス返却" is already in the kit menu, this add-in adds no kit items. g_AddinMenuSW =
         ' 0 tells DisconnectFromSW not to remove them.
-        iProcessID = iSwApp.Frame.GetSubMenuCount(swDocumentTypes_e.swDocNONE, "ｺﾚｸｼｮﾝｷｯﾄ")
-        If iProcessID > 0 Then
+        kitSubMenuCount = iSwApp.Frame.GetSubMenuCount(swDocumentTypes_e.swDocNONE, "ｺﾚｸｼｮﾝｷｯﾄ")
+        If kitSubMenuCount > 0 Then
             Dim KitMenuSubName As Object = iSwApp.Frame.GetSubMenus(swDocumentTypes_e.swDocNONE, "ｺﾚｸｼｮﾝｷｯﾄ")
-            For i = 0 To iProcessID - 1 Step 1
+            For i = 0 To kitSubMenuCount - 1 Step 1
                 If KitMenuSubName(i) = "ライセンス返却" Then
                     g_AddinMenuSW = 0
                     Exit For
