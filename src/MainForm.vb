@@ -31,7 +31,7 @@ Public Class MainForm
         '禁則文字の読込
         Dim setting As SettingFile = Nothing
         If File.Exists(SettingFilePath) Then
-            setting = XmlSerializeUtilityClass.XMLDeserialze(Of SettingFile)(SettingFilePath)
+            setting = XmlSerializeUtilityClass.XMLDeserialize(Of SettingFile)(SettingFilePath)
         End If
         If setting Is Nothing OrElse setting.ForbiddenChars Is Nothing Then
             MsgBox("設定ファイルが読み込めません。" & vbCr & SettingFilePath, MsgBoxStyle.Exclamation, "ＣＡＤ便利ツール")
@@ -41,7 +41,7 @@ Public Class MainForm
 
         '前回のフォルダ・サブフォルダ指定の読込
         If File.Exists(FormSettingFilePath) Then
-            Dim formSetting As FormSettingFile = XmlSerializeUtilityClass.XMLDeserialze(Of FormSettingFile)(FormSettingFilePath)
+            Dim formSetting As FormSettingFile = XmlSerializeUtilityClass.XMLDeserialize(Of FormSettingFile)(FormSettingFilePath)
             If formSetting IsNot Nothing Then
                 FolderTextBox.Text = formSetting.FolderPath
                 SubFolderCheckBox.Checked = formSetting.IncludeSubFolders

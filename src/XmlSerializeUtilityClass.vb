@@ -18,7 +18,7 @@ Public Class XmlSerializeUtilityClass
     ''' <param name="XMLFilePath">デシリアライズするオブジェクトのパス</param>
     ''' <returns>デシリアライズしたオブジェクト</returns>
     ''' <remarks></remarks>
-    Public Shared Function XMLDeserialze(Of T)(ByVal XMLFilePath As String) As T
+    Public Shared Function XMLDeserialize(Of T)(ByVal XMLFilePath As String) As T
         Dim serializer As New XmlSerializer(GetType(T))
 
         ' FileShare.ReadWrite allows reading while another handle has the file open for writing. A

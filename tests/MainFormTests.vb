@@ -80,7 +80,7 @@ Public Class MainFormTests
         Dim malformed As String = Path.Combine(Folder, "SettingFile.xml")
         File.WriteAllText(malformed, "<SettingFile><ForbiddenChars>#")
 
-        Assert.Null(XmlSerializeUtilityClass.XMLDeserialze(Of SettingFile)(malformed))
+        Assert.Null(XmlSerializeUtilityClass.XMLDeserialize(Of SettingFile)(malformed))
         Assert.Equal({"ＣＡＤ便利ツール: 設定ファイルが読み込めません。" & vbCr & malformed}, MessageBoxes.Answer(Sub() Call New MainForm(malformed, FormSettingFilePath).Dispose()))
     End Sub
 
