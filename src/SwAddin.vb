@@ -282,8 +282,8 @@ Public Class SwAddin
         End If
 
         ' The form is disposed when the modal dialog closes.
-        Using mainContext As MainForm = New MainForm(SettingFilePath, FormSettingFilePath)
-            mainContext.ShowDialog()
+        Using dialog As MainForm = New MainForm(SettingFilePath, FormSettingFilePath)
+            dialog.ShowDialog()
         End Using
     End Sub
 
